@@ -122,8 +122,18 @@ Public Class ClsUtil
 
     End Function
 
+    ' DEVUELVE EL TEXTO DE LA PRIMERA ENTRADA DEL ZIP EN BASE64 (EL CDR DE SUNAT)
     Public Function DescomprimirXML(ByVal CadenaC9ifrada As String) As String
-        Return Nothing
+        Try
+            Using zipCdr As New Compression.ZipArchive(New MemoryStream(Convert.FromBase64String(CadenaC9ifrada)))
+                Using srEntrada As New StreamReader(zipCdr.Entries(0).Open())
+                    Return srEntrada.ReadToEnd()
+                End Using
+            End Using
+        Catch Ex As Exception
+            Call Log.Error("Error al descomprimir el XML especificado. Catch: " & Ex.Message.ToString, 0, "", "", "", Ex)
+            Return Nothing
+        End Try
     End Function
 
     Public Function fstr_Desencriptar(ByVal CadenaCifrada As String) As String

@@ -1,0 +1,1 @@
+<%@ WebService Language="VB" CodeBehind="WSComprobante.vb" Class="eReceptor_WS.WSComprobante" %>
