@@ -5,7 +5,7 @@ Imports System.Web.Services.Protocols
 Imports System.IO
 Imports System.Xml
 ''' <summary>
-''' SOAP endpoint for invoicing requests. Every web method replaces the shared log first, then hands
+''' SOAP endpoint for invoicing requests. Every web method makes sure the shared log exists, then hands
 ''' the work to a new LPMetodos. The tempuri namespace qualifies every message in the WSDL, so
 ''' changing it breaks existing client proxies.
 ''' </summary>
@@ -24,12 +24,11 @@ Public Class WSComprobante
         If Log Is Nothing Then Log = New LogEVDARIA(solucion, False)
     End Sub
     ''' <summary>
-    ''' Closes the previous log before opening a new one, so each request writes to its own log.
-    ''' Every web method calls this first, before any work that could log.
+    ''' Every web method calls this first, before any work that could log. Concurrent requests share
+    ''' the log, so it is never closed or replaced here; it moves to each day's file by itself.
     ''' </summary>
     Private Sub InicializarLog()
-        If Log IsNot Nothing Then Log.Cerrar()
-        Log = New LogEVDARIA(solucion, False)
+        If Log Is Nothing Then Log = New LogEVDARIA(solucion, False)
     End Sub
 
 #Region "Servicios de consulta de XML"

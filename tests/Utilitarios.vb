@@ -36,6 +36,11 @@ Public Class PruebasUtilitarios
         StringAssert.Contains("causa", strTexto)
         StringAssert.DoesNotContain("info False", strTexto)
         StringAssert.Contains("info True", strTexto)
+
+        ' Another request keeps the shared log that one in progress writes to.
+        Dim oEnUso As LogEVDARIA = Log
+        Call New WSComprobante().ConsultarEstadoComprobante(New ENPeticionEstadoComprobante)
+        Assert.AreSame(oEnUso, Log)
     End Sub
 
     <Test>

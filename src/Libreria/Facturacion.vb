@@ -43,12 +43,13 @@ Namespace Global.Libreria.XML.Facturacion
     ''' <summary>
     ''' Appends to Logs/Solucion_yyyyMMdd.log under the application base directory. Info writes only
     ''' when Depurar is True; Error always writes. The file is opened on the first line and kept
-    ''' until Cerrar.
+    ''' until Cerrar; on a new day the next line opens that day's file.
     ''' </summary>
     Public Class LogEVDARIA
         Private ReadOnly strSolucion As String
         Private ReadOnly blnDepurar As Boolean
         Private oEscritor As IO.StreamWriter
+        Private strAbierto As String
 
         Public Sub New(ByVal Solucion As String, ByVal Depurar As Boolean)
             strSolucion = Solucion
@@ -72,11 +73,13 @@ Namespace Global.Libreria.XML.Facturacion
 
         Private Sub Escribir(ByVal strLinea As String)
             SyncLock Me
+                Dim strCarpeta As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Logs")
+                Dim strArchivo As String = IO.Path.Combine(strCarpeta, strSolucion & "_" & Date.Now.ToString("yyyyMMdd") & ".log")
+                If strArchivo <> strAbierto Then Cerrar()
                 If oEscritor Is Nothing Then
-                    Dim strCarpeta As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Logs")
                     IO.Directory.CreateDirectory(strCarpeta)
-                    Dim strArchivo As String = IO.Path.Combine(strCarpeta, strSolucion & "_" & Date.Now.ToString("yyyyMMdd") & ".log")
                     oEscritor = New IO.StreamWriter(New IO.FileStream(strArchivo, IO.FileMode.Append, IO.FileAccess.Write, IO.FileShare.ReadWrite)) With {.AutoFlush = True}
+                    strAbierto = strArchivo
                 End If
                 oEscritor.WriteLine(Date.Now.ToString("HH:mm:ss") & " " & strLinea)
             End SyncLock
