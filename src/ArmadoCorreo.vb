@@ -27,7 +27,7 @@ Public Class ArmadoCorreo
             ' An empty list adds no entries; the loop runs from 0 to -1.
             For i As Integer = 0 To objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos.Count - 1
                 If objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos(i) Is Nothing = True Then
-                    Cadena_Correo = Cadena_Correo & STR_Nrit2 & "* oENNumeradosNoEmitidosCab.NumeradosNoEmitidos [" & (i + 1).ToString & "/" & objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos.Count & "] = Nothing"
+                    Cadena_Correo = Cadena_Correo & STR_Nrit2 & "* oENNumeradosNoEmitidosCab.NumeradosNoEmitidos [" & (i + 1).ToString & "/" & objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos.Count & "] = Nothing<br>" & vbCrLf
                 Else
                     ' Positions are 1-based against the total, e.g. the second of five prints
                     ' [2/5].

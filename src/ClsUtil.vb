@@ -96,11 +96,10 @@ Public Class ClsUtil
 
     Public Sub CrearArchivo(ByVal strPath As String, ByVal strFile As String)
         Try
-            Dim Writter As StreamWriter
-            Writter = New System.IO.StreamWriter(strPath)
-            Writter.WriteLine(strFile)
-            Writter.Flush()
-            Writter.Dispose()
+            Using Writter As New System.IO.StreamWriter(strPath)
+                Writter.WriteLine(strFile)
+                Writter.Flush()
+            End Using
         Catch ex As Exception
             Call Log.Error("EError al tratar de crear archivos. Catch: " & ex.Message.ToString, 0, "", "", "", ex)
         End Try

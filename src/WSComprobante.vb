@@ -251,7 +251,7 @@ Public Class WSComprobante
     End Function
 
     <WebMethod()> _
-    Public Function RegistrarComunicacionBaja(ByVal oGeneral As General, ByVal Cadena As String, ByRef ListaError As List(Of DLL_EntidadNegocio.ENErrorComunicacion), ByVal IdCliente As Integer) As Boolean
+    Public Function RegistrarComunicacionBaja(ByVal oGeneral As General, ByRef Cadena As String, ByRef ListaError As List(Of DLL_EntidadNegocio.ENErrorComunicacion), ByVal IdCliente As Integer) As Boolean
         InicializarLog()
         ' tipo is copied from Cadena first, because Cadena is then reused as the message argument
         ' for CargarClase and for the call below.
