@@ -114,7 +114,7 @@ Public Class WSComprobante
                               ByVal IdComprobanteCliente As Integer, ByVal Otorgar As String) As Boolean
         InicializarLog()
         Dim oLPMetodos As New DLL_LogicaProceso.LPMetodos
-        Dim strRespuesta As String = ""
+        Dim strPeticion As String = ""
 
         Dim objAcceso As DLL_AccesoDatos.ENxmlFACT
         Dim objLn As New DLL_LogicaNegocio.LNComprobante
@@ -125,7 +125,6 @@ Public Class WSComprobante
         objAcceso = New DLL_AccesoDatos.ENxmlFACT
         objAcceso.RutaXml = rutaXMLBD
 
-        Dim oAccesoDatos = New DLL_AccesoDatos.ADComprobante
         ' Configuration must load before anything touches the database. On failure, any text
         ' CargarClase put in Cadena is replaced by a fixed message.
         If Not DLL_AccesoDatos.ADComprobante.CargarClase(objAcceso, Cadena) Then
@@ -142,7 +141,7 @@ Public Class WSComprobante
                 ' fetched while loading.
                 XMLDocument.XmlResolver = Nothing
                 ' ASMX has already read this stream to bind the parameters. Without rewinding,
-                ' Load starts at the end and throws, which leaves strRespuesta empty.
+                ' Load starts at the end and throws, which leaves strPeticion empty.
                 Dim xmlreceive As System.IO.Stream = System.Web.HttpContext.Current.Request.InputStream
                 xmlreceive.Position = 0
                 ' Disposing the reader also closes the request stream, so nothing later in the
@@ -150,21 +149,19 @@ Public Class WSComprobante
                 Using xmlReader As New StreamReader(xmlreceive, System.Text.Encoding.UTF8)
                     XMLDocument.Load(xmlReader)
                 End Using
-                strRespuesta = XMLDocument.InnerXml
+                strPeticion = XMLDocument.InnerXml
 
             Catch ex As Exception
                 ' A body that cannot be parsed is not an error here. Registration proceeds with an
                 ' empty raw request.
-                strRespuesta = ""
+                strPeticion = ""
             End Try
 
 
         End If
 
-        ' Runs whether or not the raw envelope was captured, so strRespuesta may be empty.
-        Dim rspta As Boolean = oLPMetodos.Registrar(oGeneral, oTipoComprobante, Cadena, TipoCodigo, CodigoBarras, CodigoHash, ListaError, IdComprobanteCliente, Otorgar, strRespuesta, "WS")
-
-        Return rspta
+        ' Runs whether or not the raw envelope was captured, so strPeticion may be empty.
+        Return oLPMetodos.Registrar(oGeneral, oTipoComprobante, Cadena, TipoCodigo, CodigoBarras, CodigoHash, ListaError, IdComprobanteCliente, Otorgar, strPeticion, "WS")
     End Function
 
     <WebMethod()> _
@@ -180,7 +177,6 @@ Public Class WSComprobante
         objAcceso = New DLL_AccesoDatos.ENxmlFACT
         objAcceso.RutaXml = rutaXMLBD
 
-        Dim oAccesoDatos = New DLL_AccesoDatos.ADComprobante
         If Not DLL_AccesoDatos.ADComprobante.CargarClase(objAcceso, Cadena) Then
             Cadena = "El archivo de configuración se encuentra con datos erroneos"
             Return False
@@ -190,7 +186,7 @@ Public Class WSComprobante
         Dim sRucEmpresa As String = If(IsNothing(oResumen.RucEmpresa), String.Empty, oResumen.RucEmpresa)
         ' A True result disables summary registration for this company. Only False lets the
         ' request through.
-        Dim validacion As Boolean = New DLL_LogicaProceso.LPMetodos().ValidarCorteResumenDiario(sRucEmpresa)
+        Dim validacion As Boolean = oLPMetodos.ValidarCorteResumenDiario(sRucEmpresa)
 
         If Not validacion Then
             ' Same capture rule as Registrar, using the "M_RegistrarSoapRC" mapping. When the
@@ -266,7 +262,6 @@ Public Class WSComprobante
         Dim strPeticion As String = ""
         Dim objAcceso = New DLL_AccesoDatos.ENxmlFACT
         objAcceso.RutaXml = rutaXMLBD
-        Dim oAccesoDatos = New DLL_AccesoDatos.ADComprobante
         ' If the configuration fails, the method returns False before the mapping check or
         ' registration.
         If Not DLL_AccesoDatos.ADComprobante.CargarClase(objAcceso, Cadena) Then
