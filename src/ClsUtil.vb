@@ -10,20 +10,20 @@ Public Class ClsUtil
     Public LogoEmpresa As Byte()
 
     Public Function fstr_Encriptar(ByVal CadenaDescifrada As String) As String
-        Dim myAES As TripleDESCryptoServiceProvider
+        Dim myTripleDES As TripleDESCryptoServiceProvider
         Dim IVString As String = ""
         Dim KeyString As String = "<CLAVE_CIFRADO>"
         Dim msEncrypt As Byte()
         Dim msto As MemoryStream
         Dim csto As CryptoStream
         Dim Result As String
-        myAES = New TripleDESCryptoServiceProvider
+        myTripleDES = New TripleDESCryptoServiceProvider
         Try
             msEncrypt = Encoding.Unicode.GetBytes(CadenaDescifrada)
-            myAES.Key = TruncateHash(KeyString, (myAES.KeySize \ 8))
-            myAES.IV = TruncateHash(IVString, (myAES.BlockSize \ 8))
+            myTripleDES.Key = TruncateHash(KeyString, (myTripleDES.KeySize \ 8))
+            myTripleDES.IV = TruncateHash(IVString, (myTripleDES.BlockSize \ 8))
             msto = New MemoryStream
-            csto = New CryptoStream(msto, myAES.CreateEncryptor, CryptoStreamMode.Write)
+            csto = New CryptoStream(msto, myTripleDES.CreateEncryptor, CryptoStreamMode.Write)
             csto.Write(msEncrypt, 0, msEncrypt.Length)
             csto.FlushFinalBlock()
             Result = Convert.ToBase64String(msto.ToArray())
@@ -122,9 +122,9 @@ Public Class ClsUtil
     End Function
 
     ' DEVUELVE EL TEXTO DE LA PRIMERA ENTRADA DEL ZIP EN BASE64 (EL CDR DE SUNAT)
-    Public Function DescomprimirXML(ByVal CadenaC9ifrada As String) As String
+    Public Function DescomprimirXML(ByVal CadenaCifrada As String) As String
         Try
-            Using zipCdr As New Compression.ZipArchive(New MemoryStream(Convert.FromBase64String(CadenaC9ifrada)))
+            Using zipCdr As New Compression.ZipArchive(New MemoryStream(Convert.FromBase64String(CadenaCifrada)))
                 Using srEntrada As New StreamReader(zipCdr.Entries(0).Open())
                     Return srEntrada.ReadToEnd()
                 End Using
@@ -137,7 +137,7 @@ Public Class ClsUtil
 
     Public Function fstr_Desencriptar(ByVal CadenaCifrada As String) As String
 
-        Dim myAES As TripleDESCryptoServiceProvider
+        Dim myTripleDES As TripleDESCryptoServiceProvider
         Dim IVString As String = ""
         Dim KeyString As String = "<CLAVE_CIFRADO>"
         Dim clearBytes As Byte()
@@ -145,13 +145,13 @@ Public Class ClsUtil
         Dim csto As CryptoStream
         Dim Cadena_Lectura As String
 
-        myAES = New TripleDESCryptoServiceProvider
+        myTripleDES = New TripleDESCryptoServiceProvider
         Try
             clearBytes = Convert.FromBase64String(CadenaCifrada)
             sto = New MemoryStream
-            myAES.Key = TruncateHash(KeyString, (myAES.KeySize \ 8))
-            myAES.IV = TruncateHash(IVString, (myAES.BlockSize \ 8))
-            csto = New CryptoStream(sto, myAES.CreateDecryptor(), CryptoStreamMode.Write)
+            myTripleDES.Key = TruncateHash(KeyString, (myTripleDES.KeySize \ 8))
+            myTripleDES.IV = TruncateHash(IVString, (myTripleDES.BlockSize \ 8))
+            csto = New CryptoStream(sto, myTripleDES.CreateDecryptor(), CryptoStreamMode.Write)
             csto.Write(clearBytes, 0, clearBytes.Length)
             csto.FlushFinalBlock()
             Cadena_Lectura = Encoding.Unicode.GetString(sto.ToArray())
