@@ -10,9 +10,9 @@ Public Class ArmadoCorreo
     Public Function ArmarCorreo_ComunicacionBaja(ByVal objGeneral As Libreria.XML.Facturacion.General, ByVal idcomprobante As Integer) As String
         Dim Cadena_Correo As String
         ' Already ends with "<br>", so the missing-value branches add no line break of their own.
-        Dim STR_Nrit As String = ":Nothing<br>"
+        Dim STR_Nothing As String = ":Nothing<br>"
         ' Five non-breaking spaces serve as indent, since HTML collapses plain spaces.
-        Dim STR_Nrit2 As String = "&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;"
+        Dim STR_Sangria As String = "&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;"
 
         Cadena_Correo = ""
 
@@ -21,24 +21,24 @@ Public Class ArmadoCorreo
 
             Cadena_Correo = Cadena_Correo & "ENNumeradosNoEmitidosCab:<br>" & vbCrLf
             ' A value that IsDate cannot read as a date prints ":Nothing" instead of its text.
-            If Not IsDate(objGeneral.oENNumeradosNoEmitidosCab.FechaEmision) Then Cadena_Correo = Cadena_Correo & STR_Nrit2 & ".FechaEmision:" & STR_Nrit & vbCrLf Else Cadena_Correo = Cadena_Correo & STR_Nrit2 & ".FechaEmision:" & objGeneral.oENNumeradosNoEmitidosCab.FechaEmision.ToString & "<br>" & vbCrLf
-            If Not IsDate(objGeneral.oENNumeradosNoEmitidosCab.FechaGeneracion) Then Cadena_Correo = Cadena_Correo & STR_Nrit2 & ".FechaGeneracion:" & STR_Nrit & vbCrLf Else Cadena_Correo = Cadena_Correo & STR_Nrit2 & ".FechaGeneracion:" & objGeneral.oENNumeradosNoEmitidosCab.FechaGeneracion.ToString & "<br>" & vbCrLf
+            If Not IsDate(objGeneral.oENNumeradosNoEmitidosCab.FechaEmision) Then Cadena_Correo = Cadena_Correo & STR_Sangria & ".FechaEmision:" & STR_Nothing & vbCrLf Else Cadena_Correo = Cadena_Correo & STR_Sangria & ".FechaEmision:" & objGeneral.oENNumeradosNoEmitidosCab.FechaEmision.ToString & "<br>" & vbCrLf
+            If Not IsDate(objGeneral.oENNumeradosNoEmitidosCab.FechaGeneracion) Then Cadena_Correo = Cadena_Correo & STR_Sangria & ".FechaGeneracion:" & STR_Nothing & vbCrLf Else Cadena_Correo = Cadena_Correo & STR_Sangria & ".FechaGeneracion:" & objGeneral.oENNumeradosNoEmitidosCab.FechaGeneracion.ToString & "<br>" & vbCrLf
 
             ' An empty list adds no entries; the loop runs from 0 to -1.
             For i As Integer = 0 To objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos.Count - 1
-                If objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos(i) Is Nothing = True Then
-                    Cadena_Correo = Cadena_Correo & STR_Nrit2 & "* oENNumeradosNoEmitidosCab.NumeradosNoEmitidos [" & (i + 1).ToString & "/" & objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos.Count & "] = Nothing<br>" & vbCrLf
+                If objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos(i) Is Nothing Then
+                    Cadena_Correo = Cadena_Correo & STR_Sangria & "* oENNumeradosNoEmitidosCab.NumeradosNoEmitidos [" & (i + 1).ToString & "/" & objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos.Count & "] = Nothing<br>" & vbCrLf
                 Else
                     ' Positions are 1-based against the total, e.g. the second of five prints
                     ' [2/5].
-                    Cadena_Correo = Cadena_Correo & STR_Nrit2 & "* oENNumeradosNoEmitidosCab.NumeradosNoEmitidos [" & (i + 1).ToString & "/" & objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos.Count & "]:<br>" & vbCrLf
+                    Cadena_Correo = Cadena_Correo & STR_Sangria & "* oENNumeradosNoEmitidosCab.NumeradosNoEmitidos [" & (i + 1).ToString & "/" & objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos.Count & "]:<br>" & vbCrLf
                     ' Comparing with Nothing also matches an empty string or a zero value, so
                     ' those print ":Nothing" too.
-                    If objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos(i).Item = Nothing Then Cadena_Correo = Cadena_Correo & STR_Nrit2 & STR_Nrit2 & ".Item:" & STR_Nrit & vbCrLf Else Cadena_Correo = Cadena_Correo & STR_Nrit2 & STR_Nrit2 & ".Item:" & objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos(i).Item.ToString & "<br>" & vbCrLf
-                    If objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos(i).CodigoTipoDocumento = Nothing Then Cadena_Correo = Cadena_Correo & STR_Nrit2 & STR_Nrit2 & ".CodigoTipoDocumento:" & STR_Nrit & vbCrLf Else Cadena_Correo = Cadena_Correo & STR_Nrit2 & STR_Nrit2 & ".CodigoTipoDocumento:" & objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos(i).CodigoTipoDocumento.ToString & "<br>" & vbCrLf
-                    If objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos(i).NumeroDocumento = Nothing Then Cadena_Correo = Cadena_Correo & STR_Nrit2 & STR_Nrit2 & ".NumeroDocumento:" & STR_Nrit & vbCrLf Else Cadena_Correo = Cadena_Correo & STR_Nrit2 & STR_Nrit2 & ".NumeroDocumento:" & objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos(i).NumeroDocumento.ToString & "<br>" & vbCrLf
-                    If objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos(i).SerieDocumento = Nothing Then Cadena_Correo = Cadena_Correo & STR_Nrit2 & STR_Nrit2 & ".SerieDocumento:" & STR_Nrit & vbCrLf Else Cadena_Correo = Cadena_Correo & STR_Nrit2 & STR_Nrit2 & ".SerieDocumento:" & objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos(i).SerieDocumento.ToString & "<br>" & vbCrLf
-                    If objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos(i).MotivoBaja = Nothing Then Cadena_Correo = Cadena_Correo & STR_Nrit2 & STR_Nrit2 & ".MotivoBaja:" & STR_Nrit & vbCrLf Else Cadena_Correo = Cadena_Correo & STR_Nrit2 & STR_Nrit2 & ".MotivoBaja:" & objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos(i).MotivoBaja.ToString & "<br>" & vbCrLf
+                    If objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos(i).Item = Nothing Then Cadena_Correo = Cadena_Correo & STR_Sangria & STR_Sangria & ".Item:" & STR_Nothing & vbCrLf Else Cadena_Correo = Cadena_Correo & STR_Sangria & STR_Sangria & ".Item:" & objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos(i).Item.ToString & "<br>" & vbCrLf
+                    If objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos(i).CodigoTipoDocumento = Nothing Then Cadena_Correo = Cadena_Correo & STR_Sangria & STR_Sangria & ".CodigoTipoDocumento:" & STR_Nothing & vbCrLf Else Cadena_Correo = Cadena_Correo & STR_Sangria & STR_Sangria & ".CodigoTipoDocumento:" & objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos(i).CodigoTipoDocumento.ToString & "<br>" & vbCrLf
+                    If objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos(i).NumeroDocumento = Nothing Then Cadena_Correo = Cadena_Correo & STR_Sangria & STR_Sangria & ".NumeroDocumento:" & STR_Nothing & vbCrLf Else Cadena_Correo = Cadena_Correo & STR_Sangria & STR_Sangria & ".NumeroDocumento:" & objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos(i).NumeroDocumento.ToString & "<br>" & vbCrLf
+                    If objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos(i).SerieDocumento = Nothing Then Cadena_Correo = Cadena_Correo & STR_Sangria & STR_Sangria & ".SerieDocumento:" & STR_Nothing & vbCrLf Else Cadena_Correo = Cadena_Correo & STR_Sangria & STR_Sangria & ".SerieDocumento:" & objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos(i).SerieDocumento.ToString & "<br>" & vbCrLf
+                    If objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos(i).MotivoBaja = Nothing Then Cadena_Correo = Cadena_Correo & STR_Sangria & STR_Sangria & ".MotivoBaja:" & STR_Nothing & vbCrLf Else Cadena_Correo = Cadena_Correo & STR_Sangria & STR_Sangria & ".MotivoBaja:" & objGeneral.oENNumeradosNoEmitidosCab.NumeradosNoEmitidos(i).MotivoBaja.ToString & "<br>" & vbCrLf
                 End If
             Next
 
@@ -66,18 +66,18 @@ Public Class ArmadoCorreo
     ''' </summary>
     Public Function ArmarCorreo_Peticion(ByVal oENPeticion As DLL_EntidadNegocio.ENPeticion) As String
         Dim Cadena_Correo As String
-        Dim STR_Nrit As String = ":Nothing<br>"
-        Dim STR_Nrit2 As String = "&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;"
+        Dim STR_Nothing As String = ":Nothing<br>"
+        Dim STR_Sangria As String = "&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;"
 
         Cadena_Correo = ""
 
         Try
             Cadena_Correo = Cadena_Correo & "oENPeticion:<br>" & vbCrLf
 
-            If oENPeticion.Ruc = Nothing Then Cadena_Correo = Cadena_Correo & STR_Nrit2 & ".Ruc:" & STR_Nrit & vbCrLf Else Cadena_Correo = Cadena_Correo & STR_Nrit2 & ".Ruc:" & oENPeticion.Ruc.ToString & "<br>" & vbCrLf
-            If oENPeticion.TipoComprobante = Nothing Then Cadena_Correo = Cadena_Correo & STR_Nrit2 & ".TipoComprobante:" & STR_Nrit & vbCrLf Else Cadena_Correo = Cadena_Correo & STR_Nrit2 & ".TipoComprobante:" & oENPeticion.TipoComprobante.ToString & "<br>" & vbCrLf
-            If oENPeticion.Serie = Nothing Then Cadena_Correo = Cadena_Correo & STR_Nrit2 & ".Serie:" & STR_Nrit & vbCrLf Else Cadena_Correo = Cadena_Correo & STR_Nrit2 & ".Serie:" & oENPeticion.Serie.ToString & "<br>" & vbCrLf
-            If oENPeticion.Numero = Nothing Then Cadena_Correo = Cadena_Correo & STR_Nrit2 & ".Numero:" & STR_Nrit & vbCrLf Else Cadena_Correo = Cadena_Correo & STR_Nrit2 & ".Numero:" & oENPeticion.Numero.ToString & "<br>" & vbCrLf
+            If oENPeticion.Ruc = Nothing Then Cadena_Correo = Cadena_Correo & STR_Sangria & ".Ruc:" & STR_Nothing & vbCrLf Else Cadena_Correo = Cadena_Correo & STR_Sangria & ".Ruc:" & oENPeticion.Ruc.ToString & "<br>" & vbCrLf
+            If oENPeticion.TipoComprobante = Nothing Then Cadena_Correo = Cadena_Correo & STR_Sangria & ".TipoComprobante:" & STR_Nothing & vbCrLf Else Cadena_Correo = Cadena_Correo & STR_Sangria & ".TipoComprobante:" & oENPeticion.TipoComprobante.ToString & "<br>" & vbCrLf
+            If oENPeticion.Serie = Nothing Then Cadena_Correo = Cadena_Correo & STR_Sangria & ".Serie:" & STR_Nothing & vbCrLf Else Cadena_Correo = Cadena_Correo & STR_Sangria & ".Serie:" & oENPeticion.Serie.ToString & "<br>" & vbCrLf
+            If oENPeticion.Numero = Nothing Then Cadena_Correo = Cadena_Correo & STR_Sangria & ".Numero:" & STR_Nothing & vbCrLf Else Cadena_Correo = Cadena_Correo & STR_Sangria & ".Numero:" & oENPeticion.Numero.ToString & "<br>" & vbCrLf
 
             Cadena_Correo = Cadena_Correo & "____________________________________<br>" & vbCrLf
 
